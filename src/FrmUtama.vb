@@ -16,7 +16,8 @@ Public Class FrmUtama
 
     Private Sub FrmUtama_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         oFreeNorvaFen = Nothing
-        Application.Exit()
+        ' Application.Exit closes every form again, this one too: Mono has no guard against the loop.
+        If e.CloseReason <> CloseReason.ApplicationExitCall Then Application.Exit()
     End Sub
 
     Private Sub FrmUtama_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -229,7 +230,7 @@ Public Class FrmUtama
         Dim sYear As String
         Dim sMonthDay As String
 
-        sURLPath = "http://202.155.2.90/download_data/daily/"
+        sURLPath = GetRegSetting("BEIDownloadURL", "http://202.155.2.90/download_data/daily/", False)
 
         ' Despite the name, this is True for older months, whose archives sit under a per-year
         ' subfolder. On the 5th, a date in the previous month gives 1, not > 1, so no subfolder is
