@@ -58,32 +58,46 @@ Friend Module Behind
     ''' <summary>
     ''' Shows FrmUtama as the program creates it and waits until the ticket check has refused the
     ''' stored ticket and put its dialog in front; body then works the main form behind it. Last the
-    ''' dialog is closed: the ticket is not valid, so the program ends as it would.
+    ''' dialog is closed: the ticket is not valid, so the program ends as it would. refused, where
+    ''' given, works the main form the moment the check has refused, before it opens its dialog.
     ''' </summary>
-    Sub RunBehindTicketCheck(body As Action(Of FrmUtama, FrmTicketValidation))
+    Sub RunBehindTicketCheck(body As Action(Of FrmUtama, FrmTicketValidation), Optional refused As Action(Of FrmUtama) = Nothing)
         clsFreeNorvaFen.iTicketStatus = 0
+        Messages.Clear()
+        handlers.Clear()
+        Answer = DialogResult.Yes
         Dim main As FrmUtama = Global.BQ_BEI_Downloader.My.MyProject.Forms.FrmUtama
         Dim failure As Exception = Nothing
         Dim finished As Boolean
-        WhenShown(Of FrmTicketValidation)(
-            Sub(dialog)
-                Try
-                    body(main, dialog)
-                Catch ex As Exception
-                    failure = ex
-                End Try
-                If Not dialog.IsDisposed Then dialog.Close()
-                finished = True
-            End Sub)
+        If body IsNot Nothing Then
+            WhenShown(Of FrmTicketValidation)(
+                Sub(dialog)
+                    Try
+                        body(main, dialog)
+                    Catch ex As Exception
+                        failure = ex
+                    End Try
+                    If Not dialog.IsDisposed Then dialog.Close()
+                    finished = True
+                End Sub)
+        End If
         ' The timer answers inside every loop, the ticket dialog's modal one too.
         Using answerer As New System.Windows.Forms.Timer With {.Interval = 50}
             AddHandler answerer.Tick, Sub() AnswerDialogs()
             answerer.Start()
             main.Show()
-            WaitUntil(Function() finished, 120)
+            If refused IsNot Nothing Then
+                WaitUntil(Function() clsFreeNorvaFen.iTicketStatus >= 2)
+                ' Nothing is pumped now, so the check can't open its dialog first.
+                Assert.True(SpinWait.SpinUntil(Function() clsFreeNorvaFen.iTicketStatus = 3, 30000))
+                refused(main)
+            End If
+            WaitUntil(Function() finished OrElse (body Is Nothing AndAlso main.IsDisposed), 120)
         End Using
-        If Not main.IsDisposed Then main.Close()
+        Dim ended = main.IsDisposed
+        If Not ended Then main.Close()
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+        Assert.True(ended, "the program did not end")
     End Sub
 
     ''' <summary>Pumps the message loop, answering dialogs, until done is true.</summary>

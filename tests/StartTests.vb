@@ -46,6 +46,11 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Sub FileExitEndsTheProgram()
+        RunBehindTicketCheck(Nothing, refused:=Sub(main) main.ExitToolStripMenuItem.PerformClick())
+    End Sub
+
+    <Fact>
     Sub SettingsFallBackOnTheDefaultAndReadBackWhatIsSaved()
         Using New SavedSettings("BEIWebTimeOut")
             Assert.Equal("180", GetRegSetting("BEIWebTimeOut", "180"))
