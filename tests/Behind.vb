@@ -100,7 +100,7 @@ Friend Module Behind
         Assert.True(ended, "the program did not end")
     End Sub
 
-    ''' <summary>Pumps the message loop, answering dialogs, until done is true.</summary>
+    ''' <summary>Pumps the message loop until done is true.</summary>
     Sub WaitUntil(done As Func(Of Boolean), Optional seconds As Integer = 60)
         Dim deadline = Date.Now.AddSeconds(seconds)
         Do Until done()
