@@ -67,6 +67,7 @@ Friend Module Behind
         handlers.Clear()
         Answer = DialogResult.Yes
         Dim main As FrmUtama = Global.BQ_BEI_Downloader.My.MyProject.Forms.FrmUtama
+        Dim check = GetType(FrmUtama).GetField("oFreeNorvaFen", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main)
         Dim failure As Exception = Nothing
         Dim finished As Boolean
         If body IsNot Nothing Then
@@ -81,21 +82,27 @@ Friend Module Behind
                     finished = True
                 End Sub)
         End If
-        ' The timer answers inside every loop, the ticket dialog's modal one too.
-        Using answerer As New System.Windows.Forms.Timer With {.Interval = 50}
-            AddHandler answerer.Tick, Sub() AnswerDialogs()
-            answerer.Start()
-            main.Show()
-            If refused IsNot Nothing Then
-                WaitUntil(Function() clsFreeNorvaFen.iTicketStatus >= 2)
-                ' Nothing is pumped now, so the check can't open its dialog first.
-                Assert.True(SpinWait.SpinUntil(Function() clsFreeNorvaFen.iTicketStatus = 3, 30000))
-                refused(main)
-            End If
-            WaitUntil(Function() finished OrElse (body Is Nothing AndAlso main.IsDisposed), 120)
-        End Using
-        Dim ended = main.IsDisposed
-        If Not ended Then main.Close()
+        Dim ended As Boolean
+        Try
+            ' The timer answers inside every loop, the ticket dialog's modal one too.
+            Using answerer As New System.Windows.Forms.Timer With {.Interval = 50}
+                AddHandler answerer.Tick, Sub() AnswerDialogs()
+                answerer.Start()
+                main.Show()
+                If refused IsNot Nothing Then
+                    WaitUntil(Function() clsFreeNorvaFen.iTicketStatus >= 2)
+                    ' Nothing is pumped now, so the check can't open its dialog first.
+                    Assert.True(SpinWait.SpinUntil(Function() clsFreeNorvaFen.iTicketStatus = 3, 30000))
+                    refused(main)
+                End If
+                WaitUntil(Function() finished OrElse (body Is Nothing AndAlso main.IsDisposed), 120)
+            End Using
+        Finally
+            ended = main.IsDisposed
+            If Not ended Then main.Close()
+            ' The program's process would end here; this one goes on, so the check's timer is stopped.
+            CType(check.GetType().GetProperty("oTimer", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(check), IDisposable).Dispose()
+        End Try
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
         Assert.True(ended, "the program did not end")
     End Sub
