@@ -2,7 +2,7 @@
 ' compiles this folder into the program elsewhere, where System.Data's OleDb classes throw
 ' NotImplementedException. It holds only what FrmUtama calls: a connection whose Data Source folder
 ' is the database, and an adapter that runs one SELECT over dBase III files (each DBF file a table)
-' with at most one LEFT [OUTER] JOIN ... ON a.x = b.y.
+' with one LEFT [OUTER] JOIN ... ON a.x = b.y.
 Imports System.Globalization
 Imports System.IO
 Imports System.Text
@@ -40,7 +40,7 @@ Namespace Global.System.Data.OleDb
 
         Private Shared ReadOnly oQuery As New Regex(
             "^\s*SELECT\s+(?<cols>.+?)\s+FROM\s+(?<lt>\w+)\s+(?:AS\s+)?(?<la>\w+)" &
-            "(?:\s+LEFT\s+(?:OUTER\s+)?JOIN\s+(?<rt>\w+)\s+(?:AS\s+)?(?<ra>\w+)\s+ON\s+(?<a1>\w+)\.(?<c1>\w+)\s*=\s*(?<a2>\w+)\.(?<c2>\w+))?\s*$",
+            "\s+LEFT\s+(?:OUTER\s+)?JOIN\s+(?<rt>\w+)\s+(?:AS\s+)?(?<ra>\w+)\s+ON\s+(?<a1>\w+)\.(?<c1>\w+)\s*=\s*(?<a2>\w+)\.(?<c2>\w+)\s*$",
             RegexOptions.IgnoreCase Or RegexOptions.Singleline)
 
         Private ReadOnly sSelect As String
@@ -61,20 +61,14 @@ Namespace Global.System.Data.OleDb
             Dim oTables As New Dictionary(Of String, DataTable)(StringComparer.OrdinalIgnoreCase)
             Dim sLeft As String = oMatch.Groups("la").Value
             oTables(sLeft) = ReadDbf(sFolder, oMatch.Groups("lt").Value)
-            Dim sRight As String = Nothing
-            Dim sLeftKey As String = Nothing, sRightKey As String = Nothing
-            If oMatch.Groups("rt").Success Then
-                sRight = oMatch.Groups("ra").Value
-                oTables(sRight) = ReadDbf(sFolder, oMatch.Groups("rt").Value)
-                ' The ON clause may name the two sides in either order.
-                If String.Compare(oMatch.Groups("a1").Value, sLeft, True) = 0 Then
-                    sLeftKey = oMatch.Groups("c1").Value : sRightKey = oMatch.Groups("c2").Value
-                Else
-                    sLeftKey = oMatch.Groups("c2").Value : sRightKey = oMatch.Groups("c1").Value
-                End If
-                CheckColumn(oTables, sRight, sRightKey)
-                CheckColumn(oTables, sLeft, sLeftKey)
-            End If
+            Dim sRight As String = oMatch.Groups("ra").Value
+            oTables(sRight) = ReadDbf(sFolder, oMatch.Groups("rt").Value)
+            ' The ON clause may name the two sides in either order.
+            Dim bLeftFirst As Boolean = String.Compare(oMatch.Groups("a1").Value, sLeft, True) = 0
+            Dim sLeftKey As String = oMatch.Groups(If(bLeftFirst, "c1", "c2")).Value
+            Dim sRightKey As String = oMatch.Groups(If(bLeftFirst, "c2", "c1")).Value
+            CheckColumn(oTables, sRight, sRightKey)
+            CheckColumn(oTables, sLeft, sLeftKey)
 
             ' The select list: alias-qualified columns, named in the result by the column alone.
             Dim oResult As New DataTable("Table")
@@ -92,14 +86,12 @@ Namespace Global.System.Data.OleDb
 
             For Each oLeftRow As DataRow In oTables(sLeft).Rows
                 Dim aMatches As New List(Of DataRow)
-                If sRight IsNot Nothing Then
-                    Dim oKey As Object = oLeftRow(sLeftKey)
-                    For Each oRightRow As DataRow In oTables(sRight).Rows
-                        If oKey IsNot DBNull.Value AndAlso oKey.Equals(oRightRow(sRightKey)) Then
-                            aMatches.Add(oRightRow)
-                        End If
-                    Next
-                End If
+                Dim oKey As Object = oLeftRow(sLeftKey)
+                For Each oRightRow As DataRow In oTables(sRight).Rows
+                    If oKey IsNot DBNull.Value AndAlso oKey.Equals(oRightRow(sRightKey)) Then
+                        aMatches.Add(oRightRow)
+                    End If
+                Next
                 ' A left row with no match is kept once, with DBNull in the right table's columns.
                 If aMatches.Count = 0 Then aMatches.Add(Nothing)
                 For Each oRightRow As DataRow In aMatches
