@@ -201,11 +201,13 @@ Public Class FrmUtama
 
 
     ''' <summary>
-    ''' Runs after both normal completion and cancellation, and returns the form to idle.
+    ''' Runs after normal completion, cancellation and an error, returns the form to idle and shows
+    ''' the error.
     ''' </summary>
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         ProsesGoEnd()
         ToolStripStatusLabel1.Text = "Ready"
+        If e.Error IsNot Nothing Then TampilError(e.Error.Message)
     End Sub
 
 
@@ -302,8 +304,8 @@ Public Class FrmUtama
         ' Conversion runs only when both DBF files are present.
         If bSuskes Then
             bSuskes = MentahToASCIIText(dTglTrans, sTempBEIMentahFolder, sTargetFolder)
-            If bSuskes Then
-
+            If Not bSuskes Then
+                Throw New Exception("Konversi data BEI tanggal " & dTglTrans.ToString("yyyy/MM/dd") & " gagal. Proses download dihentikan.")
             End If
         End If
 

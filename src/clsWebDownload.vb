@@ -88,8 +88,8 @@ Public Class clsWebDownload
             MyFilePath = myTmp
         Else
             Try
-                If File.Exists(MyFilePath) Then
-                    File.Delete(MyFilePath)
+                If File.Exists(myTmp) Then
+                    File.Delete(myTmp)
                     MyFilePath = ""
                 End If
             Catch ex As Exception

@@ -21,10 +21,11 @@ Public Class ConversionTests
                         Assert.Equal(ExpectedText(day, stocks, False), File.ReadAllText(text))
                         Download(main, day, day, target, suffix:=True)
                         Assert.Equal(ExpectedText(day, stocks, True), File.ReadAllText(text))
-                        ' A stock code twice in the summary fails the day: the header stays alone.
+                        Assert.Empty(Messages)
+                        ' A stock code twice in the summary fails the day: the header stays alone and the run says so.
                         Download(main, doubled, doubled, target)
                         Assert.Equal(ExpectedText(doubled, {}, False), File.ReadAllText(Path.Combine(target, "MS980108.TXT")))
-                        Assert.Empty(Messages)
+                        Assert.Equal({"Konversi data BEI tanggal 1998/01/08 gagal. Proses download dihentikan."}, Messages)
                     End Sub)
             End Using
         Finally

@@ -38,7 +38,10 @@ Public Class DownloadTests
             Sub(main, server, target)
                 Dim shown As New List(Of String)
                 AddHandler main.BackgroundWorker1.ProgressChanged, Sub() shown.Add(main.ToolStripStatusLabel1.Text & " " & main.ToolStripProgressBar1.Value)
+                Dim temporary = Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp")
                 Download(main, #1/9/1998#, #1/14/1998#, target)
+                ' The 404's empty download is not left behind.
+                Assert.DoesNotContain(Directory.GetFiles(Path.GetTempPath(), "tmp*.tmp").Except(temporary), Function(f) New FileInfo(f).Length = 0)
                 ' 1998/01/13 has no archives (404) and 10 and 11 are a weekend.
                 Assert.Equal({"MS980109.TXT", "MS980112.TXT", "MS980114.TXT"}, Files(target))
                 For Each day In days
