@@ -219,7 +219,7 @@ Public Class FrmUtama
     Private Sub CekdanSedot(ByVal worker As System.ComponentModel.BackgroundWorker, ByVal dTglTrans As DateTime, ByVal sTargetFolder As String)
         Dim bExist As Boolean
         Dim bIsCurrentMonth As Boolean
-        Dim bSuskes As Boolean
+        Dim bSukses As Boolean
         Dim nCase As Integer
         Dim sTargetZipFullPath As String
         Dim sTargetZipFileName As String
@@ -274,7 +274,7 @@ Public Class FrmUtama
 
             bExist = File.Exists(sTargetZipFullPath & "\" & sTargetZipFileName)
             If bExist Then
-                bSuskes = True
+                bSukses = True
             Else
                 oWebDL = New clsWebDownload()
                 oWebDL.URIAddress = sURLFile
@@ -287,24 +287,24 @@ Public Class FrmUtama
                 ElseIf oWebDL.StatusCode = HttpStatusCode.OK Then
                     sDownloadedFilePath = oWebDL.FilePath
                     If nCase < 3 Then
-                        bSuskes = MdlZip.ExtractFile(sDownloadedFilePath, sTargetZipFileName, sTargetZipFullPath)
+                        bSukses = MdlZip.ExtractFile(sDownloadedFilePath, sTargetZipFileName, sTargetZipFullPath)
                     Else
                         IO.File.Move(sDownloadedFilePath, sTargetZipFullPath & "\" & sTargetZipFileName)
                     End If
                 Else
-                    bSuskes = False
+                    bSukses = False
                 End If
             End If
-            If Not bSuskes Then
+            If Not bSukses Then
                 Exit Do
             End If
             nCase = nCase + 1
         Loop Until nCase > 2
 
         ' Conversion runs only when both DBF files are present.
-        If bSuskes Then
-            bSuskes = MentahToASCIIText(dTglTrans, sTempBEIMentahFolder, sTargetFolder)
-            If Not bSuskes Then
+        If bSukses Then
+            bSukses = MentahToASCIIText(dTglTrans, sTempBEIMentahFolder, sTargetFolder)
+            If Not bSukses Then
                 Throw New Exception("Konversi data BEI tanggal " & dTglTrans.ToString("yyyy/MM/dd") & " gagal. Proses download dihentikan.")
             End If
         End If
