@@ -218,7 +218,7 @@ Public Class FrmUtama
     ''' </summary>
     Private Sub CekdanSedot(ByVal worker As System.ComponentModel.BackgroundWorker, ByVal dTglTrans As DateTime, ByVal sTargetFolder As String)
         Dim bExist As Boolean
-        Dim bIsCurrentMonth As Boolean
+        Dim bIsPastMonth As Boolean
         Dim bSukses As Boolean
         Dim nCase As Integer
         Dim sTargetZipFullPath As String
@@ -234,13 +234,13 @@ Public Class FrmUtama
 
         sURLPath = GetRegSetting("BEIDownloadURL", "http://202.155.2.90/download_data/daily/", False)
 
-        ' Despite the name, this is True for older months, whose archives sit under a per-year
-        ' subfolder. On the 5th, a date in the previous month gives 1, not > 1, so no subfolder is
-        ' used. On the 15th the same date gives True.
+        ' True for older months, whose archives sit under a per-year subfolder. On the 5th, a date
+        ' in the previous month gives 1, not > 1, so no subfolder is used. On the 15th the same
+        ' date gives True.
         If DateTime.Today.Day < 10 Then
-            bIsCurrentMonth = DateDiff(DateInterval.Month, dTglTrans, DateTime.Today) > 1
+            bIsPastMonth = DateDiff(DateInterval.Month, dTglTrans, DateTime.Today) > 1
         Else
-            bIsCurrentMonth = DateDiff(DateInterval.Month, dTglTrans, DateTime.Today) > 0
+            bIsPastMonth = DateDiff(DateInterval.Month, dTglTrans, DateTime.Today) > 0
         End If
 
         sYear = dTglTrans.ToString("yyyy")
@@ -264,12 +264,12 @@ Public Class FrmUtama
                 Case 1
                     sTargetZipFileName = "SO" & sMonthDay & ".DBF"
                     sTargetZipFullPath = sTempBEIMentahFolder & "\" & sYear
-                    sURLFile = sURLPath & "Stock_First_Trx" & IIf(bIsCurrentMonth, "/SO" & sYear, "") & "/" & "SO" & sMonthDay & ".ZIP"
+                    sURLFile = sURLPath & "Stock_First_Trx" & IIf(bIsPastMonth, "/SO" & sYear, "") & "/" & "SO" & sMonthDay & ".ZIP"
 
                 Case 2
                     sTargetZipFileName = "SS" & sMonthDay & ".DBF"
                     sTargetZipFullPath = sTempBEIMentahFolder & "\" & sYear
-                    sURLFile = sURLPath & "Stock_Summary" & IIf(bIsCurrentMonth, "/SS" & sYear, "") & "/" & "SS" & sMonthDay & ".ZIP"
+                    sURLFile = sURLPath & "Stock_Summary" & IIf(bIsPastMonth, "/SS" & sYear, "") & "/" & "SS" & sMonthDay & ".ZIP"
             End Select
 
             bExist = File.Exists(sTargetZipFullPath & "\" & sTargetZipFileName)
