@@ -131,7 +131,7 @@ Public Class FrmUtama
 
             If bSukses Then
                 ' Index order 0, 1, 2 must match the reads of e.Argument in DoWork.
-                BackgroundWorker1.RunWorkerAsync((New Object() {DTPDari.Value, DTPHingga.Value, TbTargetFolder.Text.Trim}))
+                BackgroundWorker1.RunWorkerAsync(New Object() {DTPDari.Value, DTPHingga.Value, TbTargetFolder.Text.Trim})
                 ' Re-enabled so the same button can act as Stop.
                 BtGo.Enabled = True
                 BtGo.Focus()
@@ -380,7 +380,7 @@ Public Class FrmUtama
             End If
 
             ' The date is written as MM/dd/yyyy, and columns follow the header order.
-            sTextBuff = dtTrans.ToString("MM/dd/yyyy") & "," & sTicker & "," & nOpen & "," & nHigh & "," & nLow & "," & nClose & "," & CStr(nVol) & vbCrLf
+            sTextBuff = dtTrans.ToString("MM/dd/yyyy") & "," & sTicker & "," & nOpen & "," & nHigh & "," & nLow & "," & nClose & "," & nVol & vbCrLf
             File.AppendAllText(sTargetTXT, sTextBuff)
         Next
 
