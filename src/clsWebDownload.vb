@@ -36,7 +36,7 @@ Public Class clsWebDownload
     Public Sub GoDownload(ByVal worker As System.ComponentModel.BackgroundWorker)
         Dim myReq As HttpWebRequest
         Dim myRes As HttpWebResponse
-        Myres = Nothing
+        myRes = Nothing
         Dim myStrm As Stream
         myStrm = Nothing
         Dim myFS As FileStream
