@@ -6,14 +6,14 @@ Module MdlZip
 
 
     Public Function ExtractFile(ByVal srcZipFilePath As String, ByVal sFileName As String, ByVal sDestDirPath As String) As Boolean
-        Dim gzipStream As ZipInputStream
+        Dim zipStream As ZipInputStream
         Dim data() As Byte
         Dim unzipStream As FileStream
         Dim size As Integer
 
         Try
-            gzipStream = New ZipInputStream(New FileStream(srcZipFilePath, FileMode.Open, FileAccess.Read))
-            Dim currEntry As ZipEntry = gzipStream.GetNextEntry
+            zipStream = New ZipInputStream(New FileStream(srcZipFilePath, FileMode.Open, FileAccess.Read))
+            Dim currEntry As ZipEntry = zipStream.GetNextEntry
             While Not currEntry Is Nothing
                 ' Names are compared case-insensitively, and only the first matching file entry is
                 ' extracted.
@@ -23,10 +23,10 @@ Module MdlZip
                     ' the result False.
                     unzipStream = New FileStream(sDestDirPath & "\" & currEntry.Name, FileMode.Create, FileAccess.Write)
                     ReDim data(4096)
-                    size = gzipStream.Read(data, 0, 4096)
+                    size = zipStream.Read(data, 0, 4096)
                     While size > 0
                         unzipStream.Write(data, 0, size)
-                        size = gzipStream.Read(data, 0, 4096)
+                        size = zipStream.Read(data, 0, 4096)
                     End While
                     unzipStream.Close()
                     ' Timestamps are set only after Close, so the write does not change them
@@ -38,7 +38,7 @@ Module MdlZip
                 End If
                 ' A corrupt entry header ends the search and the function returns False.
                 Try
-                    currEntry = gzipStream.GetNextEntry()
+                    currEntry = zipStream.GetNextEntry()
                 Catch exc As Exception
                     currEntry = Nothing
                 End Try
@@ -47,8 +47,8 @@ Module MdlZip
         Catch exc As Exception
             ExtractFile = False
         Finally
-            If Not gzipStream Is Nothing Then
-                gzipStream.Close()
+            If Not zipStream Is Nothing Then
+                zipStream.Close()
             End If
             If Not unzipStream Is Nothing Then
                 unzipStream.Close()
